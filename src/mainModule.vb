@@ -96,6 +96,9 @@ Module mainModule
 
         Dim success As Boolean = False
         success = SetLocalTime(systTime)
+        If Not success Then
+            Throw New ComponentModel.Win32Exception()
+        End If
 
     End Sub
 

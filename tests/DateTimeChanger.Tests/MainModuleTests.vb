@@ -32,6 +32,9 @@ Public Class MainModuleTests
         Assert.Contains("Setting new date:", result.Output)
         Assert.Contains("New Time", result.Output)
         Assert.Contains("SetLocalTime 2026-12-24 12:00:00.250 day 4", result.Asked)
+        Dim refused = Finish(Start("1600-12-24 12:00:00", "silent")).Output
+        Assert.Contains("ERROR!", refused)
+        Assert.DoesNotContain("New Time", refused)
     End Sub
 
     <Fact>
