@@ -1,7 +1,7 @@
 /* Stand-in for Windows' kernel32.dll, built as libkernel32.dll.so so that .NET finds it for the
    SetLocalTime that src/mainModule.vb declares. It sets no clock: it writes the SYSTEMTIME that it
    was asked to set, all eight fields, as one line on standard error and returns TRUE, or, like
-   Windows, refuses a year outside 1601-30827 with FALSE and EINVAL. */
+   Windows, refuses a year before 1601 with FALSE and EINVAL. */
 #include <errno.h>
 #include <stdio.h>
 
@@ -11,7 +11,7 @@ typedef struct {
 
 int SetLocalTime(const SYSTEMTIME *time)
 {
-    if (time->year < 1601 || time->year > 30827) {
+    if (time->year < 1601) {
         errno = EINVAL;
         return 0;
     }
