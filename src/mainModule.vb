@@ -94,9 +94,7 @@ Module mainModule
         systTime.second = p_newDate.Second
         systTime.milliseconds = p_newDate.Millisecond
 
-        Dim success As Boolean = False
-        success = SetLocalTime(systTime)
-        If Not success Then
+        If Not SetLocalTime(systTime) Then
             Throw New ComponentModel.Win32Exception()
         End If
 
